@@ -1,8 +1,8 @@
 ''' <summary>
-''' These fields are shared add-in-wide and stay Nothing, or 0 for RETCOD, until assigned.
+''' These fields are shared add-in-wide and stay Nothing until assigned.
 ''' </summary>
 Public Module Module1
-    Public RETCOD As Integer
+    Public RETCOD As String
     Public XIDS As String
     Public XIVE As String
     Public XVXX As String
