@@ -41,8 +41,12 @@ Public Module Plugins
             Sub()
                 If Application.OpenForms.Count = 0 Then Return
                 timer.Stop()
-                action(Application.OpenForms(0))
-                Application.OpenForms(0).Close()
+                Dim form = Application.OpenForms(0)
+                Try
+                    action(form)
+                Finally
+                    form.Close()
+                End Try
             End Sub
         timer.Start()
     End Sub
