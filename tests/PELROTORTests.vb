@@ -30,8 +30,9 @@ Public Class PELROTORTests
         Try
             Assert.Matches(CHAVE, Lisp("VALNEROINFONCHAVEX", "V6")(0))
             Assert.Equal({""}, Lisp("VALNEROINFONCHAVEX", "V8"))
-            File.Move(exe, Path.Combine(root, "TOPOCAD2000V8_TESTE.exe"))
-            exe = Path.Combine(root, "TOPOCAD2000V8_TESTE.exe")
+            Dim renamed = Path.Combine(root, "TOPOCAD2000V8_TESTE.exe")
+            File.Move(exe, renamed)
+            exe = renamed
             Assert.Matches(CHAVE, Lisp("VALNEROINFONCHAVEX", "V8")(0))
             Assert.Equal({""}, Lisp("VALNEROINFONCHAVEX", "V6"))
         Finally
