@@ -1,17 +1,13 @@
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.IO;
 using System.Net;
-using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
-#nullable disable
 namespace FTP
 {
   public class RALDAVO : Autodesk.AutoCAD.Runtime.IExtensionApplication
   {
-    [DllImport("acad.exe", CharSet = CharSet.Auto, EntryPoint = "ads_queueexpr", ExactSpelling = false, PreserveSig = true, SetLastError = true)]
+    [DllImport("acad.exe", CharSet = CharSet.Auto, EntryPoint = "ads_queueexpr", SetLastError = true)]
     private static extern int ads_queueexpr([MarshalAs(UnmanagedType.VBByRefStr)] ref string strExpr);
 
     void Autodesk.AutoCAD.Runtime.IExtensionApplication.Initialize()
@@ -43,11 +39,10 @@ namespace FTP
         str1 = "MEMORIALCAD";
       if (File.Exists("QFCAD2000.MNU"))
         str1 = "QFCAD2000";
-      string str2 = StringType.FromObject(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#DRVT", (object) "C:\\"));
-      string str3 = StringType.FromObject(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#CADV", (object) "2000"));
-      string str4 = StringType.FromObject(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NSERIE0", (object) "T00000"));
-      DateTime now = DateTime.Now;
-      string str5 = now.ToString("yyyyMMdd_HHmmssff");
+      string str2 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#DRVT", "C:\\"));
+      string str3 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#CADV", "2000"));
+      string str4 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NSERIE0", "T00000"));
+      string str5 = DateTime.Now.ToString("yyyyMMdd_HHmmssff");
       string str6 = str1 + "_" + str4 + "_" + str5 + ".TXT";
       string _FileName = str2 + str6;
       string _UploadPath = "ftp://vendor.example/public/DADOS/" + str6;
@@ -55,9 +50,9 @@ namespace FTP
       streamWriter.WriteLine(Environment.GetEnvironmentVariable("COMPUTERNAME"));
       streamWriter.WriteLine(Environment.GetEnvironmentVariable("USERNAME"));
       streamWriter.WriteLine(str5);
-      streamWriter.WriteLine(RuntimeHelpers.GetObjectValue(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "NSERIE", (object) str1)));
-      streamWriter.WriteLine(RuntimeHelpers.GetObjectValue(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NEMPRESA", (object) "")));
-      streamWriter.WriteLine(RuntimeHelpers.GetObjectValue(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NUSUARIO", (object) "")));
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "NSERIE", str1));
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NEMPRESA", ""));
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NUSUARIO", ""));
       streamWriter.WriteLine(str3);
       streamWriter.Close();
       this.UploadFile(_FileName, _UploadPath, "FTP_USER", "FTP_PASSWORD");
@@ -67,10 +62,10 @@ namespace FTP
     {
       FileInfo fileInfo1 = new FileInfo(_FileName);
       FtpWebRequest ftpWebRequest = (FtpWebRequest) WebRequest.Create(new Uri(_UploadPath));
-      ftpWebRequest.Credentials = (ICredentials) new NetworkCredential(_FTPUser, _FTPPass);
+      ftpWebRequest.Credentials = new NetworkCredential(_FTPUser, _FTPPass);
       ftpWebRequest.KeepAlive = false;
       ftpWebRequest.Timeout = 20000;
-      ftpWebRequest.Method = "STOR";
+      ftpWebRequest.Method = WebRequestMethods.Ftp.UploadFile;
       ftpWebRequest.UseBinary = true;
       ftpWebRequest.ContentLength = fileInfo1.Length;
       int bufferSize = 2048;
@@ -90,29 +85,24 @@ namespace FTP
         fileStream.Close();
         fileStream.Dispose();
       }
-      catch (Autodesk.AutoCAD.Runtime.Exception ex)
+      catch (Autodesk.AutoCAD.Runtime.Exception)
       {
-        ProjectData.SetProjectError((Exception) ex);
-        ProjectData.ClearProjectError();
       }
     }
 
     public bool ExisteConexaoInternet(string url)
     {
       bool result;
-      Uri url1 = new Uri(url);
-      WebRequest webRequest = WebRequest.Create(url1);
+      WebRequest webRequest = WebRequest.Create(new Uri(url));
       try
       {
         WebResponse webResponse = webRequest.GetResponse();
         webResponse.Close();
         result = true;
       }
-      catch (System.Exception ex)
+      catch (System.Exception)
       {
-        ProjectData.SetProjectError(ex);
         result = false;
-        ProjectData.ClearProjectError();
       }
       return result;
     }
