@@ -28,49 +28,49 @@ namespace FTP
 
     private void SUB_FTPUPLOAD()
     {
-      string str1 = "VALNERO";
+      string product = "VALNERO";
       if (File.Exists("TOPOCAD2000.VLX"))
-        str1 = "TOPOCAD2000";
+        product = "TOPOCAD2000";
       if (File.Exists("PERFIS2000.VLX"))
-        str1 = "PERFIS2000";
+        product = "PERFIS2000";
       if (File.Exists("UTILCAD2000.MNU"))
-        str1 = "UTILCAD2000";
+        product = "UTILCAD2000";
       if (File.Exists("MEMORIALCAD.VLX"))
-        str1 = "MEMORIALCAD";
+        product = "MEMORIALCAD";
       if (File.Exists("QFCAD2000.MNU"))
-        str1 = "QFCAD2000";
-      string str2 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#DRVT", "C:\\"));
-      string str3 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "#CADV", "2000"));
-      string str4 = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NSERIE0", "T00000"));
-      string str5 = DateTime.Now.ToString("yyyyMMdd_HHmmssff");
-      string str6 = str1 + "_" + str4 + "_" + str5 + ".TXT";
-      string _FileName = str2 + str6;
-      string _UploadPath = "ftp://vendor.example/public/DADOS/" + str6;
+        product = "QFCAD2000";
+      string folder = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\", "#DRVT", "C:\\"));
+      string cadVersion = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\", "#CADV", "2000"));
+      string serial = Convert.ToString(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\" + cadVersion + "\\", "NSERIE0", "T00000"));
+      string timeStamp = DateTime.Now.ToString("yyyyMMdd_HHmmssff");
+      string name = product + "_" + serial + "_" + timeStamp + ".TXT";
+      string _FileName = folder + name;
+      string _UploadPath = "ftp://vendor.example/public/DADOS/" + name;
       StreamWriter streamWriter = new StreamWriter(_FileName);
       streamWriter.WriteLine(Environment.GetEnvironmentVariable("COMPUTERNAME"));
       streamWriter.WriteLine(Environment.GetEnvironmentVariable("USERNAME"));
-      streamWriter.WriteLine(str5);
-      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\", "NSERIE", str1));
-      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NEMPRESA", ""));
-      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + str1 + "\\" + str3 + "\\", "NUSUARIO", ""));
-      streamWriter.WriteLine(str3);
+      streamWriter.WriteLine(timeStamp);
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\", "NSERIE", product));
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\" + cadVersion + "\\", "NEMPRESA", ""));
+      streamWriter.WriteLine(My.MyProject.Computer.Registry.GetValue("HKEY_CURRENT_USER\\Software\\Valnero\\" + product + "\\" + cadVersion + "\\", "NUSUARIO", ""));
+      streamWriter.WriteLine(cadVersion);
       streamWriter.Close();
       this.UploadFile(_FileName, _UploadPath, "FTP_USER", "FTP_PASSWORD");
     }
 
     public void UploadFile(string _FileName, string _UploadPath, string _FTPUser, string _FTPPass)
     {
-      FileInfo fileInfo1 = new FileInfo(_FileName);
+      FileInfo fileInfo = new FileInfo(_FileName);
       FtpWebRequest ftpWebRequest = (FtpWebRequest) WebRequest.Create(new Uri(_UploadPath));
       ftpWebRequest.Credentials = new NetworkCredential(_FTPUser, _FTPPass);
       ftpWebRequest.KeepAlive = false;
       ftpWebRequest.Timeout = 20000;
       ftpWebRequest.Method = WebRequestMethods.Ftp.UploadFile;
       ftpWebRequest.UseBinary = true;
-      ftpWebRequest.ContentLength = fileInfo1.Length;
+      ftpWebRequest.ContentLength = fileInfo.Length;
       int bufferSize = 2048;
       byte[] buffer = new byte[bufferSize];
-      FileStream fileStream = fileInfo1.OpenRead();
+      FileStream fileStream = fileInfo.OpenRead();
       try
       {
         Stream stream = ftpWebRequest.GetRequestStream();
