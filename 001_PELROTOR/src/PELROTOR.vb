@@ -166,13 +166,13 @@ Public Class PELROTOR
     <LispFunction("ABRE_URL")> _
     Public Function ABRE_URL(ByVal rbfArgs As ResultBuffer) As ResultBuffer
         Dim lispValueArray As Array = rbfArgs.AsArray
-        Dim VL1 As String
-        VL1 = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        Dim URL As String
+        URL = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
         On Error Resume Next
         Dim linkUri As Uri = Nothing
         ' Only absolute http or https URIs are opened. Any other input is ignored without an
         ' error.
-        If Uri.TryCreate(VL1, UriKind.Absolute, linkUri) AndAlso _
+        If Uri.TryCreate(URL, UriKind.Absolute, linkUri) AndAlso _
            (linkUri.Scheme = Uri.UriSchemeHttp Or linkUri.Scheme = Uri.UriSchemeHttps) Then
             System.Diagnostics.Process.Start(linkUri.AbsoluteUri)
         End If
@@ -185,18 +185,18 @@ Public Class PELROTOR
 
     End Function
     ''' <summary>
-    ''' VL1 is the drive root and VL2 the new label. The API result in VL3 is not checked, so
-    ''' "OKX" is always returned.
+    ''' Gives the drive root ROOT the label VOLNAME. The API's result is not checked, so "OKX" is
+    ''' always returned.
     ''' </summary>
     <LispFunction("VALNERO_LABEL_PENDRIVE")> _
     Public Function VALNERO_LABEL_PENDRIVE(ByVal rbfArgs As ResultBuffer) As ResultBuffer
         Dim lispValueArray As Array = rbfArgs.AsArray
-        Dim VL1 As String
-        VL1 = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
-        Dim VL2 As String, VL3 As Long
-        VL2 = CType(lispValueArray(1), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        Dim ROOT As String
+        ROOT = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        Dim VOLNAME As String
+        VOLNAME = CType(lispValueArray(1), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
         On Error Resume Next
-        VL3 = SetVolumeLabel(VL1, VL2)
+        SetVolumeLabel(ROOT, VOLNAME)
         'Formata o retorno com o código gerado para LISP
         Dim rb As New ResultBuffer( _
         New TypedValue(CType(LispDataType.Text, Integer), "OKX"))
@@ -205,33 +205,33 @@ Public Class PELROTOR
 
     End Function
     ''' <summary>
-    ''' VX1 is latitude, VX2 longitude and VX3 the API key, matching the Elevation API
+    ''' Takes the latitude, longitude and API key, matching the Elevation API
     ''' "locations=lat,lng" format. Returns (status elevation).
     ''' </summary>
     <LispFunction("IMPALTGH")> _
     Public Function IMPALTGH(ByVal rbfArgs As ResultBuffer) As ResultBuffer
         Dim lispValueArray As Array = rbfArgs.AsArray
-        Dim VX1 As String, VX2 As String, VX3 As String, VX4 As String, VX5 As String, vxlink As String
-        VX1 = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
-        VX2 = CType(lispValueArray(1), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
-        VX3 = CType(lispValueArray(2), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        Dim LAT As String, LNG As String, KEY As String, ELEVATION As String, STATUS As String, vxlink As String
+        LAT = CType(lispValueArray(0), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        LNG = CType(lispValueArray(1), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
+        KEY = CType(lispValueArray(2), ZwSoft.ZwCAD.DatabaseServices.TypedValue).Value
         ' Defaults returned if the request or parsing fails, since On Error Resume Next skips
         ' to the return.
-        VX4 = "0" : VX5 = ""
+        ELEVATION = "0" : STATUS = ""
         On Error Resume Next
-        vxlink = "https://maps.googleapis.com/maps/api/elevation/xml?locations=" & VX1 & "," & VX2 & "&key=" & VX3
+        vxlink = "https://maps.googleapis.com/maps/api/elevation/xml?locations=" & LAT & "," & LNG & "&key=" & KEY
         Dim MyXMLParser As New MXMLParser
-        Dim VR1 As MXMLParser.Xmlnode
+        Dim NODE As MXMLParser.Xmlnode
         ' If a tag appears more than once, the last occurrence's text is kept.
-        For Each VR1 In MyXMLParser.Readhttps(vxlink)
-            If VR1.GetName = "status" Then VX5 = VR1.GetText
-            If VR1.GetName = "elevation" Then VX4 = VR1.GetText
+        For Each NODE In MyXMLParser.Readhttps(vxlink)
+            If NODE.GetName = "status" Then STATUS = NODE.GetText
+            If NODE.GetName = "elevation" Then ELEVATION = NODE.GetText
         Next
 
         'Formata o retorno com o código gerado para LISP
         Dim rb As New ResultBuffer( _
-        New TypedValue(CType(LispDataType.Text, Integer), VX5), _
-        New TypedValue(CType(LispDataType.Text, Integer), VX4))
+        New TypedValue(CType(LispDataType.Text, Integer), STATUS), _
+        New TypedValue(CType(LispDataType.Text, Integer), ELEVATION))
         'Retorna o resultado para LISP
         Return (rb)
 
